@@ -71,7 +71,7 @@ Module modSMessage1
     ''' Runs on the caller's connection and transaction and never opens or closes them. Returns
     ''' False after showing the error, and commit or rollback is left to the caller.
     ''' </summary>
-    Public Function Sql2CommandFun交易(ByVal ST As String, ByRef Conn As SqlClient.SqlConnection, ByRef Transaction) As Boolean  'Sql 1.1
+    Public Function Sql2CommandFun交易(ByVal ST As String, ByRef Conn As SqlClient.SqlConnection, ByRef Transaction As Object) As Boolean  'Sql 1.1
 
         Dim SqlComm As SqlCommand
         Try
@@ -96,7 +96,7 @@ Module modSMessage1
     ''' <summary>
     ''' This is the Jet counterpart of Sql2CommandFun交易. Its error message leaves out the statement.
     ''' </summary>
-    Public Function JetCommandFun交易(ByVal ST As String, ByRef Conn As OleDb.OleDbConnection, ByRef Transaction) As Boolean
+    Public Function JetCommandFun交易(ByVal ST As String, ByRef Conn As OleDb.OleDbConnection, ByRef Transaction As Object) As Boolean
         Dim JetComm As OleDb.OleDbCommand
         Try
             JetComm = New OleDb.OleDbCommand
@@ -239,7 +239,7 @@ Module modSMessage1
     End Function
     '-------------------------------------------------------------
     '載入員工資料
-    Public Sub 載入員工資料(ByVal listBo, ByVal Department As String)
+    Public Sub 載入員工資料(ByVal listBo As Object, ByVal Department As String)
         Dim Dpstr As String
         Dim Rs
         Dim Conn
