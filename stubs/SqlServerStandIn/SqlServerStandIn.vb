@@ -214,11 +214,11 @@ Module SqlServerStandIn
         Done(w, 0, 0, 0)
     End Sub
 
-    ''' <summary>N'' literals, CONVERT(NCHAR(8), column, 112) and INT IDENTITY(1,1) in SQLite's terms.</summary>
+    ''' <summary>N'' literals, CONVERT(NCHAR(8), column, 112) and an INT IDENTITY(1,1) key in SQLite's terms.</summary>
     Private Function Translate(ByVal sql As String) As String
         sql = Regex.Replace(sql, "(?<![\w'])N'", "'", RegexOptions.IgnoreCase)
         sql = Regex.Replace(sql, "CONVERT\s*\(\s*NCHAR\s*\(\s*8\s*\)\s*,\s*([\w.]+)\s*,\s*112\s*\)", "strftime('%Y%m%d',$1)", RegexOptions.IgnoreCase)
-        Return Regex.Replace(sql, "\bINT\s+IDENTITY\s*\(\s*1\s*,\s*1\s*\)", "INTEGER", RegexOptions.IgnoreCase)
+        Return Regex.Replace(sql, "\bINT\s+IDENTITY\s*\(\s*1\s*,\s*1\s*\)\s+PRIMARY\s+KEY", "INTEGER PRIMARY KEY AUTOINCREMENT", RegexOptions.IgnoreCase)
     End Function
 
     ''' <summary>Runs a batch in SQLite and writes every result set, then the final DONE.</summary>
