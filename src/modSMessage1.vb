@@ -14,7 +14,7 @@ Module modSMessage1
     ''' <summary>
     ''' Run this before building any SQL that uses DatStr or Nstring. DatStr is the date-literal
     ''' delimiter: a quote for SQL Server, # for Jet. Nstring is the N prefix for Unicode literals
-    ''' in both modes.
+    ''' on SQL Server, and empty for Jet, whose SQL has no N'' literals.
     ''' </summary>
     Public Sub MAIN1()
         If SqlVerFlag = True Then
@@ -24,7 +24,7 @@ Module modSMessage1
         Else
 
             DatStr = "#"
-            Nstring = "N"
+            Nstring = ""
         End If
     End Sub
 
