@@ -108,21 +108,23 @@ Public Class HistoryTests
         End Using
     End Sub
 
-    Private Shared Sub SelectRows(ByVal screen As F025_歷史訊息, ByVal ParamArray senders As String())
+    ''' <summary>The supervisor's screen: the rows of these senders selected, then 清除 clicked.</summary>
+    Private Shared Function Clear(ByVal ParamArray senders As String()) As F025_歷史訊息
+        Dim screen = Open("總監督")
         screen.dgMessage.ClearSelection()
         For Each row As DataGridViewRow In screen.dgMessage.Rows
             row.Selected = senders.Contains(NoNull(row.Cells("Sender").Value))
         Next
-    End Sub
+        screen.Button1.PerformClick()
+        Return screen
+    End Function
 
     <Fact>
     Public Sub DeleteAsksFirstThenNeedsASelection()
         Connect("總監督")
         AddMessage("a", Now, "乙")
         Using dialogs As New Dialogs(DialogResult.Yes)
-            Dim screen = Open("總監督")
-            SelectRows(screen)
-            screen.Button1.PerformClick()
+            Dim screen = Clear()
             Assert.Equal({"確定要清除這些歷史訊息", "請先選取要刪除的資料。"}, dialogs.Texts)
             Assert.Equal(1L, CLng(Execute("SELECT COUNT(*) FROM D024_Immediate_Communication")))
             screen.Close()
@@ -136,9 +138,7 @@ Public Class HistoryTests
             AddMessage(sender, Now, "乙")
         Next
         Using dialogs As New Dialogs(DialogResult.Yes, DialogResult.Yes)
-            Dim screen = Open("總監督")
-            SelectRows(screen, "a", "c")
-            screen.Button1.PerformClick()
+            Dim screen = Clear("a", "c")
             Assert.Equal(2, dialogs.Texts.Count)
             Assert.Equal({"b"}, Shown(screen, "Sender"))
             Assert.Equal("b", Execute("SELECT Sender FROM D024_Immediate_Communication"))
@@ -156,9 +156,7 @@ Public Class HistoryTests
         Execute("CREATE TRIGGER refuse BEFORE DELETE ON D024_Immediate_Communication WHEN (SELECT COUNT(*) FROM D024_Immediate_Communication) < 3 BEGIN SELECT RAISE(ABORT, 'refused'); END")
         Try
             Using dialogs As New Dialogs(DialogResult.Yes, DialogResult.Yes, DialogResult.OK)
-                Dim screen = Open("總監督")
-                SelectRows(screen, "a", "c")
-                screen.Button1.PerformClick()
+                Dim screen = Clear("a", "c")
                 Assert.Contains("refused", dialogs.Texts.Last())
                 Assert.Equal(3, Shown(screen, "Sender").Length)
                 screen.Close()
