@@ -2,8 +2,8 @@
 ' A small TDS 7.4 server on 127.0.0.1 that keeps its data in SQLite (Mono.Data.Sqlite), which does
 ' the real work. It speaks only what System.Data.SqlClient sends for this program: PRELOGIN
 ' without encryption, LOGIN7 (any login is taken), SQL batches, RPC sp_executesql, transaction
-' requests (begin, commit, rollback) and attention, and it turns the few T-SQL forms that SQLite
-' lacks into SQLite's. An empty database gets the schema file at start.
+' requests (begin, commit, rollback), and it turns the few T-SQL forms that SQLite lacks into
+' SQLite's. An empty database gets the schema file at start.
 ' Usage: mono SqlServerStandIn.exe <port> <database file> <schema .sql>
 Imports System.Net
 Imports System.Net.Sockets
@@ -73,10 +73,7 @@ Module SqlServerStandIn
                             Case &H3 ' RPC
                                 Rpc(db, message, w)
                             Case &HE ' transaction manager request
-                                transactionId += 1
                                 TransactionRequest(db, message, transactionId, w)
-                            Case &H6 ' attention: every answer is already sent whole
-                                Done(w, &H20, 0, 0)
                             Case Else
                                 Throw New NotSupportedException("TDS packet type " & type)
                         End Select
@@ -195,8 +192,9 @@ Module SqlServerStandIn
         Loop
     End Function
 
-    Private Sub TransactionRequest(ByVal db As SqliteConnection, ByVal message As Byte(), ByVal id As Long, ByVal w As BinaryWriter)
+    Private Sub TransactionRequest(ByVal db As SqliteConnection, ByVal message As Byte(), ByRef id As Long, ByVal w As BinaryWriter)
         Dim request = BitConverter.ToUInt16(message, BitConverter.ToInt32(message, 0))
+        If request = 5 Then id += 1
         Dim descriptor = BitConverter.GetBytes(id)
         Select Case request
             Case 5 ' begin
@@ -236,7 +234,7 @@ Module SqlServerStandIn
         End Using
     End Sub
 
-    ''' <summary>Column types: bigint, float, datetime or nvarchar(max), from the values themselves.</summary>
+    ''' <summary>Column types: bigint, datetime or nvarchar(max), from the values themselves.</summary>
     Private Sub WriteRows(ByVal reader As SqliteDataReader, ByVal w As BinaryWriter)
         Dim rows As New List(Of Object())
         While reader.Read()
@@ -257,9 +255,6 @@ Module SqlServerStandIn
                 Case TypeCode.Boolean, TypeCode.Byte, TypeCode.Int16, TypeCode.Int32, TypeCode.Int64
                     kinds(i) = TypeCode.Int64
                     w.Write(New Byte() {&H26, 8})
-                Case TypeCode.Single, TypeCode.Double, TypeCode.Decimal
-                    kinds(i) = TypeCode.Double
-                    w.Write(New Byte() {&H6D, 8})
                 Case TypeCode.DateTime
                     w.Write(New Byte() {&H6F, 8})
                 Case Else
@@ -288,7 +283,6 @@ Module SqlServerStandIn
                 Else
                     w.Write(CByte(8))
                     If kinds(i) = TypeCode.Int64 Then w.Write(CLng(value))
-                    If kinds(i) = TypeCode.Double Then w.Write(CDbl(value))
                     If kinds(i) = TypeCode.DateTime Then
                         w.Write((CDate(value).Date - New Date(1900, 1, 1)).Days)
                         w.Write(CUInt(Math.Round(CDate(value).TimeOfDay.TotalMilliseconds * 0.3)))
