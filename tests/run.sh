@@ -6,17 +6,15 @@ cd "$(dirname "$0")/.."
 dotnet build stubs/SqlServerStandIn -c Release -nologo -v q
 dotnet build tests/SMessage.Tests -c Release -nologo -v q
 work=$(mktemp -d)
-trap 'kill $(jobs -p) 2>/dev/null || true; rm -rf "$work"' EXIT
+trap 'kill $(jobs -p) 2>/dev/null || true; wait; rm -rf "$work"' EXIT
 if [ -z "${DISPLAY:-}" ]; then
-  Xvfb :87 -screen 0 1280x1024x24 -nolisten tcp &
-  export DISPLAY=:87
+  Xvfb -displayfd 3 -screen 0 1280x1024x24 -nolisten tcp 3> "$work/display" &
+  for _ in $(seq 100); do [ -s "$work/display" ] && break; sleep 0.1; done
+  export DISPLAY=":$(cat "$work/display")"
 fi
 port=${SMESSAGE_PORT:-14330}
 mono stubs/SqlServerStandIn/bin/Release/net48/SqlServerStandIn.exe "$port" "$work/test.db" src/SMessage.sql &
-for _ in $(seq 100); do
-  [ -e "/tmp/.X11-unix/X${DISPLAY#*:}" ] && (echo > "/dev/tcp/127.0.0.1/$port") 2>/dev/null && break
-  sleep 0.1
-done
+for _ in $(seq 100); do (echo > "/dev/tcp/127.0.0.1/$port") 2>/dev/null && break; sleep 0.1; done
 export SMESSAGE_CONNECTION="Data Source=127.0.0.1,$port;User ID=sa;Password=test"
 timeout 900 mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
   tests/SMessage.Tests/bin/Release/net48/SMessage.Tests.dll -noappdomain -parallel none

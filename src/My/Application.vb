@@ -1,7 +1,8 @@
 Namespace My
     ''' <summary>
-    ''' Starts the History Messages screen: SMessage.exe "連線字串" "使用者" [語系], then MAIN1
-    ''' before any SQL. The application ends when the screen closes.
+    ''' SMessage.exe "<connection string>" "<user name>" [<language id>]: the startup sets the
+    ''' globals and runs MAIN1 before any SQL, then opens the History Messages screen; the
+    ''' application ends when that screen closes.
     ''' </summary>
     Partial Friend Class MyApplication
         Protected Overrides Sub OnCreateMainForm()
