@@ -1,7 +1,6 @@
 ''' <summary>The History Messages screen, F025_歷史訊息, and the start that opens it.</summary>
 Public Class HistoryTests
     Private Shared Function Open(ByVal user As String) As F025_歷史訊息
-        PwsSourceString = Connection
         UserName = user
         Dim screen As New F025_歷史訊息
         screen.Show()
