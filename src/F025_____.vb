@@ -128,12 +128,12 @@ Public Class F025_歷史訊息
             whereString = "( SenderDate  >= #" & daterange & "#  AND  SenderDate <= #" & starday & "#  ) "
         End If
 
-        ' Matched against fixed text; any other text, including item text read from resources in
-        ' another language, sorts by Sender.
-        Select Case ComboBox1.Text.ToString
-            Case "留言時間"
+        ' Matched by the item's place in the list, so item text read from resources in another
+        ' language sorts the same; any other text sorts by Sender.
+        Select Case ComboBox1.FindStringExact(ComboBox1.Text)
+            Case 1 ' 留言時間
                 orderString = " Order By SenderDate"
-            Case "閱讀時間"
+            Case 2 ' 閱讀時間
                 orderString = " Order By ReadDate"
             Case Else
                 orderString = " Order By Sender"

@@ -103,6 +103,12 @@ Public Class HistoryTests
             screen.ComboBox1.SelectedIndex = 2
             screen.Button2.PerformClick()
             Assert.Equal({"b", "c", "a"}, Shown(screen, "Sender"))
+            ' The items as this form's resources in another language would give them.
+            screen.ComboBox1.Items.Clear()
+            screen.ComboBox1.Items.AddRange({"Sender", "Sent", "Read"})
+            screen.ComboBox1.SelectedIndex = 1
+            screen.Button2.PerformClick()
+            Assert.Equal({"c", "a", "b"}, Shown(screen, "Sender"))
             screen.Close()
         End Using
     End Sub
