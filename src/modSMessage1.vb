@@ -73,7 +73,7 @@ Module modSMessage1
     ''' </summary>
     Public Function Sql2CommandFun交易(ByVal ST As String, ByRef Conn As SqlClient.SqlConnection, ByRef Transaction As Object) As Boolean  'Sql 1.1
 
-        Dim SqlComm As SqlCommand
+        Dim SqlComm As SqlCommand = Nothing
         Try
             SqlComm = New SqlClient.SqlCommand
 
@@ -84,20 +84,21 @@ Module modSMessage1
                 .Transaction = Transaction
                 .ExecuteScalar()
 
-                .Dispose()
             End With
             Sql2CommandFun交易 = True
         Catch ex As Exception
             MsgBox(ex.Message & vbCrLf & ST)  '2015.02.05
             Sql2CommandFun交易 = False
 
+        Finally
+            If SqlComm IsNot Nothing Then SqlComm.Dispose()
         End Try
     End Function
     ''' <summary>
     ''' This is the Jet counterpart of Sql2CommandFun交易. Its error message leaves out the statement.
     ''' </summary>
     Public Function JetCommandFun交易(ByVal ST As String, ByRef Conn As OleDb.OleDbConnection, ByRef Transaction As Object) As Boolean
-        Dim JetComm As OleDb.OleDbCommand
+        Dim JetComm As OleDb.OleDbCommand = Nothing
         Try
             JetComm = New OleDb.OleDbCommand
 
@@ -107,13 +108,14 @@ Module modSMessage1
                 .Transaction = Transaction
                 .CommandText = ST
                 .ExecuteScalar()
-                .Dispose()
             End With
             JetCommandFun交易 = True
         Catch ex As Exception
             MsgBox(ex.Message)
             JetCommandFun交易 = False
 
+        Finally
+            If JetComm IsNot Nothing Then JetComm.Dispose()
         End Try
     End Function
 
@@ -138,12 +140,14 @@ Module modSMessage1
                     Combox.Items.Add(NoNull(Rs("EL17A8")))
                 End If
             End While
-            Rs.close() : Conn.close()
 
         Catch ex As NullReferenceException
             MessageBox.Show("" & ex.Message)
         Catch ex As Exception
             MessageBox.Show("" & ex.Message)
+        Finally
+            If Rs IsNot Nothing Then Rs.close()
+            If Conn IsNot Nothing Then Conn.close()
         End Try
 
 
@@ -183,6 +187,7 @@ Module modSMessage1
             cmmd = Nothing ' 2015.04.09
             Return result
         Catch ex As SqlException
+            If conn IsNot Nothing Then conn.Close()
             ' The message suggests the server dropped an idle connection. Answering Yes retries
             ' with a fresh connection, and there is no limit on how many times the user can retry.
             ' Answering No returns Nothing.
@@ -195,6 +200,7 @@ Module modSMessage1
             End If
             Return Nothing
         Catch ex As Exception
+            If conn IsNot Nothing Then conn.Close()
             MsgBox(ex.Message & vbCrLf & "語法:" & A)
             Return Nothing
         End Try
@@ -276,9 +282,11 @@ Module modSMessage1
                     listBo.Items.Add(NoNull(Rs("EL17A2")))
                 End If
             End While
-            Rs.CLOSE() : Conn.Close()
         Catch ex As Exception
             MessageBox.Show(ex.Message & vbCrLf & "模組:載入員工資料")
+        Finally
+            If Rs IsNot Nothing Then Rs.CLOSE()
+            If Conn IsNot Nothing Then Conn.Close()
         End Try
 
     End Sub
