@@ -94,38 +94,38 @@ Public Class F025_歷史訊息
         Dim ds As DataSet
         Dim tn As String
         Dim daterange As String
-        Dim starday As String = Format(Now, "yyyyMMdd")
+        Dim endDay As String = Format(Now, "yyyyMMdd")
         Dim orderString As String
         Dim whereString As String
-        Dim Now92 As Date
+        Dim todayMidnight As Date
         Dim byReceiver As Boolean = False
         ' Today at midnight, so day offsets count whole calendar days. RadioButton4 starts seven
         ' days back, so with today included it shows eight days.
-        Now92 = CDate(Format(Now, "yyyy/MM/dd"))
+        todayMidnight = CDate(Format(Now, "yyyy/MM/dd"))
         Me.Cursor = Cursors.WaitCursor
         If RadioButton1.Checked Then
             daterange = Format(Now, "yyyy/MM/dd")
         ElseIf RadioButton2.Checked Then
-            daterange = Format(DateAdd("d", -1, Now92), "yyyy/MM/dd")
+            daterange = Format(DateAdd("d", -1, todayMidnight), "yyyy/MM/dd")
         ElseIf RadioButton3.Checked Then
-            daterange = Format(DateAdd("d", -3, Now92), "yyyy/MM/dd")
+            daterange = Format(DateAdd("d", -3, todayMidnight), "yyyy/MM/dd")
         ElseIf RadioButton4.Checked Then
-            daterange = Format(DateAdd("d", -7, Now92), "yyyy/MM/dd")
+            daterange = Format(DateAdd("d", -7, todayMidnight), "yyyy/MM/dd")
         Else
-            daterange = Format(DateAdd("d", -365, Now92), "yyyy/MM/dd")
+            daterange = Format(DateAdd("d", -365, todayMidnight), "yyyy/MM/dd")
         End If
 
         If SqlVerFlag Then
             daterange = Replace(daterange, "/", "")
             ' CONVERT style 112 gives yyyyMMdd text, and fixed-width digit strings sort like
             ' dates, so both end days are included whole.
-            whereString = " ('" & starday & "' >= CONVERT(NCHAR(8),SenderDate,112)  AND '" & daterange & "' <= CONVERT(Nchar(8),SenderDate,112)  ) "
+            whereString = " ('" & endDay & "' >= CONVERT(NCHAR(8),SenderDate,112)  AND '" & daterange & "' <= CONVERT(Nchar(8),SenderDate,112)  ) "
         Else
             ' Access compares full date-time literals, so the range runs from 00:00:00 on the
             ' start day to 23:59:59 today.
             daterange = daterange & " 00:00:00"
-            starday = Format(Now92, "yyyy/MM/dd") & " 23:59:59"
-            whereString = "( SenderDate  >= #" & daterange & "#  AND  SenderDate <= #" & starday & "#  ) "
+            endDay = Format(todayMidnight, "yyyy/MM/dd") & " 23:59:59"
+            whereString = "( SenderDate  >= #" & daterange & "#  AND  SenderDate <= #" & endDay & "#  ) "
         End If
 
         ' Matched by the item's place in the list, so item text read from resources in another
