@@ -142,9 +142,9 @@ Module modSMessage1
             End While
 
         Catch ex As NullReferenceException
-            MessageBox.Show("" & ex.Message)
+            MessageBox.Show(ex.Message)
         Catch ex As Exception
-            MessageBox.Show("" & ex.Message)
+            MessageBox.Show(ex.Message)
         Finally
             If Rs IsNot Nothing Then Rs.close()
             If Conn IsNot Nothing Then Conn.close()
