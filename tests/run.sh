@@ -9,7 +9,8 @@ work=$(mktemp -d)
 trap 'kill $(jobs -p) 2>/dev/null || true; wait; rm -rf "$work"' EXIT
 if [ -z "${DISPLAY:-}" ]; then
   Xvfb -displayfd 3 -screen 0 1280x1024x24 -nolisten tcp 3> "$work/display" &
-  for _ in $(seq 600); do [ -s "$work/display" ] && break; sleep 0.1; done
+  for _ in $(seq 3000); do [ -s "$work/display" ] && break; sleep 0.1; done
+  [ -s "$work/display" ] || { echo "Xvfb gave no display in 5 minutes" >&2; exit 1; }
   export DISPLAY=":$(cat "$work/display")"
 fi
 port=${SMESSAGE_PORT:-14330}
