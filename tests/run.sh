@@ -8,9 +8,11 @@ dotnet build tests/SMessage.Tests -c Release -nologo -v q
 work=$(mktemp -d)
 trap 'kill $(jobs -p) 2>/dev/null || true; wait; rm -rf "$work"' EXIT
 if [ -z "${DISPLAY:-}" ]; then
-  Xvfb -displayfd 3 -screen 0 1280x1024x24 -nolisten tcp 3> "$work/display" &
-  for _ in $(seq 3000); do [ -s "$work/display" ] && break; sleep 0.1; done
-  [ -s "$work/display" ] || { echo "Xvfb gave no display in 5 minutes" >&2; exit 1; }
+  # -noreset: else Xvfb resets when its last client leaves and drops a connection that comes
+  # meanwhile; the test process opens and closes one before its forms open theirs.
+  Xvfb -displayfd 3 -screen 0 1280x1024x24 -nolisten tcp -noreset 3> "$work/display" &
+  for _ in $(seq 600); do [ -s "$work/display" ] && break; sleep 0.1; done
+  [ -s "$work/display" ] || { echo "Xvfb gave no display in a minute" >&2; exit 1; }
   export DISPLAY=":$(cat "$work/display")"
 fi
 port=${SMESSAGE_PORT:-14330}
